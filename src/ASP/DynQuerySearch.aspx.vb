@@ -12,6 +12,7 @@ Namespace ASP
     ''' </summary>
     Public Class dynreport_dynquerysearch_aspx
         Inherits Global.DynQuerySearch
+        Implements System.Web.SessionState.IRequiresSessionState
 
         ''' <summary>
         ''' These shared fields are filled by the first instance and then reused by every later

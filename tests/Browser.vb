@@ -55,8 +55,9 @@ Public Class Browser
             If name <> "" AndAlso Attribute(input.Value, "type") <> "button" Then Fields(name) = Attribute(input.Value, "value")
         Next
         For Each list As Match In Regex.Matches(markup, "<select\b[^>]*>.*?</select>", RegexOptions.Singleline)
-            Dim values = Options(list.Value).Select(Function(o) Attribute(o, "value")).ToList()
-            Dim chosen = Options(list.Value).Where(Function(o) o.Contains("selected=")).Select(Function(o) Attribute(o, "value"))
+            Dim tags As List(Of String) = Options(list.Value)
+            Dim values = tags.Select(Function(o) Attribute(o, "value")).ToList()
+            Dim chosen = tags.Where(Function(o) o.Contains("selected=")).Select(Function(o) Attribute(o, "value"))
             Fields.Remove(Attribute(list.Value, "name"))
             If values.Count > 0 Then Fields(Attribute(list.Value, "name")) = If(chosen.FirstOrDefault(), values(0))
         Next

@@ -10,13 +10,13 @@ Public Class Browser
     Private ReadOnly client As New HttpClient(New HttpClientHandler With {.AllowAutoRedirect = False})
     Private address As String
 
-    Public Function Open(Optional ByVal query As String = "") As String
+    Public Sub Open(Optional ByVal query As String = "")
         address = Site & query
-        Return Receive(client.GetAsync(address).Result)
-    End Function
+        Receive(client.GetAsync(address).Result)
+    End Sub
 
     ''' <summary>With async, posts the way the browser's UpdatePanel does and reads the delta answer.</summary>
-    Public Function PostBack(ByVal target As String, Optional ByVal async As Boolean = False) As String
+    Public Sub PostBack(ByVal target As String, Optional ByVal async As Boolean = False)
         Dim form As New Dictionary(Of String, String)(Fields)
         form("__EVENTTARGET") = target
         form("__EVENTARGUMENT") = ""
@@ -27,15 +27,15 @@ Public Class Browser
             request.Headers.Add("X-MicrosoftAjax", "Delta=true")
         End If
         request.Content = New FormUrlEncodedContent(form)
-        Return Receive(client.SendAsync(request).Result)
-    End Function
+        Receive(client.SendAsync(request).Result)
+    End Sub
 
-    Private Function Receive(ByVal response As HttpResponseMessage) As String
+    Private Sub Receive(ByVal response As HttpResponseMessage)
         Answer = response
         Html = response.Content.ReadAsStringAsync().Result
         If Not Regex.IsMatch(Html, "^\d+\|") Then
             ReadFields(Html)
-            Return Html
+            Return
         End If
         ' A delta answer is a run of length|type|id|content| entries.
         Dim at As Integer = 0
@@ -46,8 +46,7 @@ Public Class Browser
             If parts(1) = "updatePanel" Then ReadFields(content)
             at += parts(0).Length + parts(1).Length + parts(2).Length + content.Length + 4
         Loop
-        Return Html
-    End Function
+    End Sub
 
     Private Sub ReadFields(ByVal markup As String)
         For Each input As Match In Regex.Matches(markup, "<input\b[^>]*>")
@@ -74,7 +73,7 @@ Public Class Browser
         Return Options(id).Select(Function(o) Net.WebUtility.HtmlDecode(Regex.Replace(o, "<[^>]*>", ""))).ToList()
     End Function
 
-    Public Shared Function Attribute(ByVal tag As String, ByVal name As String) As String
+    Private Shared Function Attribute(ByVal tag As String, ByVal name As String) As String
         Return Net.WebUtility.HtmlDecode(Regex.Match(tag.Substring(0, tag.IndexOf(">") + 1), "\s" & name & "=""([^""]*)""").Groups(1).Value)
     End Function
 End Class

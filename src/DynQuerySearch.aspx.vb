@@ -19,7 +19,7 @@ Partial Class DynQuerySearch
             ssql &= " where A.SHT_NAME=B.CMODULE and  active='Y' and B.ENTRY_REPORT='R' order by modl_name "
             cdataset = classobj.DatasetFill("module", ssql, erstring)
             If erstring <> "" Then
-                Response.Redirect("../ErrorForm.aspx?&viewstring=" & erstring)
+                Response.Redirect("../ErrorForm.aspx?&viewstring=" & Server.UrlEncode(erstring))
             End If
 
             drpmodule.DataTextField = "modl_name"
@@ -40,7 +40,7 @@ Partial Class DynQuerySearch
             ssql = "Select Nvl(sht_name,'XX') sht_name From mmdynmodule Where Active = 'Y' And Modl_code = " & CLng(drpmodule.SelectedItem.Value)
             shname = classobj.SingleValue(ssql, erstring)
             If erstring <> "" Then
-                Response.Redirect("ErrorForm.aspx?ViewString=" & Server.UrlEncode(erstring))
+                Response.Redirect("../ErrorForm.aspx?ViewString=" & Server.UrlEncode(erstring))
             End If
 
             ssql = " Select Nmain_menu Id, Initcap(Submenu_name) Mdesc From Submenu Where Cmodule = '" & Replace(shname, "'", "''") & "' and Entry_report ='R' Order by Submenu_name "
@@ -48,7 +48,7 @@ Partial Class DynQuerySearch
             cdataset.Clear()
             cdataset = classobj.DatasetFill("Hmmenu", ssql, erstring)
             If erstring <> "" Then
-                Response.Redirect("ErrorForm.aspx?ViewString=" & Server.UrlEncode(erstring))
+                Response.Redirect("../ErrorForm.aspx?ViewString=" & Server.UrlEncode(erstring))
             End If
 
             ddlsub.DataTextField = "Mdesc"
@@ -111,7 +111,7 @@ Partial Class DynQuerySearch
         ssql &= "  Order By RPT_NAME"
         cdataset = classobj.DatasetFill("report", ssql, erstring)
         If erstring <> "" Then
-            Response.Redirect("Errorform.aspx?viewstring=" & erstring)
+            Response.Redirect("../ErrorForm.aspx?viewstring=" & Server.UrlEncode(erstring))
         End If
 
         ' Rows get 1-based serial numbers in query order, so three rows are numbered 1, 2 and 3.
@@ -168,7 +168,7 @@ Partial Class DynQuerySearch
         cdataset.Clear()
         cdataset = classobj.DatasetFill("Hmmenu", ssql, erstring)
         If erstring <> "" Then
-            Response.Redirect("ErrorForm.aspx?ViewString=" & Server.UrlEncode(erstring))
+            Response.Redirect("../ErrorForm.aspx?ViewString=" & Server.UrlEncode(erstring))
         End If
 
         ddlsub.DataTextField = "Mdesc"

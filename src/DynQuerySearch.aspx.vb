@@ -116,7 +116,6 @@ Partial Class DynQuerySearch
 
         ' Rows get 1-based serial numbers in query order, so three rows are numbered 1, 2 and 3.
         Dim i As Integer = 1
-        Dim anos As Integer = cdataset.Tables(0).Rows.Count
         Do While i <= cdataset.Tables(0).Rows.Count
             With cdataset.Tables(0).Rows(i - 1)
                 .BeginEdit()

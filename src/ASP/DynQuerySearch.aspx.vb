@@ -73,9 +73,8 @@ Namespace ASP
 
         Private Function BuildHead() As HtmlHead
             Dim head As New HtmlHead("head")
-            Dim title As HtmlTitle = BuildTitle()
             Dim parser As IParserAccessor = head
-            parser.AddParsedSubObject(title)
+            parser.AddParsedSubObject(BuildTitle())
             parser.AddParsedSubObject(BuildStyleSheetLink())
             parser.AddParsedSubObject(BuildJQueryUiLink())
             ' Resource slices must stay contiguous: 0+727=727, 727+518=1245, 1245+290=1535,
@@ -231,13 +230,12 @@ Namespace ASP
             Dim container As DataGridItem = DirectCast(literal.BindingContainer, DataGridItem)
             ' CLng throws if RPT_CODE is DBNull or not numeric, so every row bound to the grid
             ' needs a numeric code.
-            literal.SetDataBoundString(0, Convert.ToString(FillUrl(CLng(DataBinder.Eval(container, "DataItem.RPT_CODE"))), CultureInfo.CurrentCulture))
+            literal.SetDataBoundString(0, FillUrl(CLng(DataBinder.Eval(container, "DataItem.RPT_CODE"))))
         End Sub
 
         Private Sub BuildEditColumnContent(ByVal container As Control)
-            Dim literal As DataBoundLiteralControl = BuildEditLinkLiteral()
             Dim parser As IParserAccessor = container
-            parser.AddParsedSubObject(literal)
+            parser.AddParsedSubObject(BuildEditLinkLiteral())
         End Sub
 
         Private Function BuildEditColumn() As TemplateColumn
